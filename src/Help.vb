@@ -280,7 +280,8 @@ Public Class HelpConfig
             helpLink = Helper.UrlCombine(Me.HelpDirectory, "Help")
         End If
         If IO.Directory.Exists(helpFilesDirectory) Then
-            Return $"file:///{Helper.UrlCombine(helpLink, fName)}"
+            ' A rooted Unix path brings its own leading slash, which would make its first folder the host.
+            Return $"file:///{Helper.UrlCombine(helpLink, fName).TrimStart("/"c)}"
         Else
             Return String.Empty
         End If

@@ -1,0 +1,11 @@
+''' <summary>
+''' Shows the application's title while the help is looked up. Main runs no message loop
+''' meanwhile, so the form handles its pending messages, its painting too, once it is shown.
+''' </summary>
+Public Class SplashScreen
+    Protected Overrides Sub SetVisibleCore(value As Boolean)
+        Me.lblTitle.Text = My.Application.Info.Title
+        MyBase.SetVisibleCore(value)
+        If value Then Application.DoEvents()
+    End Sub
+End Class
