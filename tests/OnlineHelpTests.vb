@@ -1,8 +1,6 @@
 Public Class OnlineHelpTests
     Private Const StartPage = "http://www.helpportal.example/help/700/management/index.html?start.html"
 
-    Friend Shared ReadOnly LogFile As String = Path.Combine(Path.GetDirectoryName(GetType(HelpConfig).Assembly.Location), "CynoDor.Debug.dat")
-
     <Fact>
     Public Sub OnlineHelpDownloadsConfigAndGivesOnlineAddress()
         Using New PortalStandIn()
@@ -35,6 +33,6 @@ Public Class OnlineHelpTests
         Assert.True(File.Exists(Path.Combine(folder, HelpConfig.FilenameHelpconfig)))
         Dim shown = Assert.Throws(Of Fehler.InfoException)(Function() help.GetUri(1002))
         Assert.Equal(Global.CynoDor.Help.My.Resources.HelpNotAvailable, shown.Message)
-        Assert.Contains("http://www.helpportal.example/Help/700/CynoDor_Management/Topic.xml", File.ReadLines(LogFile).Last())
+        Assert.Contains("http://www.helpportal.example/Help/700/CynoDor_Management/Topic.xml", File.ReadLines(ErrorTests.LogFile).Last())
     End Sub
 End Class
