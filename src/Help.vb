@@ -184,14 +184,14 @@ Public Class HelpConfig
     End Sub
 
     ''' <summary>
-    ''' Any failure is logged and the document loaded from the original file is kept.
+    ''' The document loaded from the original file is kept when the download fails, and on any
+    ''' other failure, which is logged.
     ''' </summary>
     Private Sub RefreshOnlineHelpConfig()
         Try
             If Me.HelpConfigDocument.Settings.UseOnlineHelp Then
                 Dim localFileName As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetFileName(Me.FileName))
-                Me.DownloadHelpConfig(localFileName)
-                If IO.File.Exists(localFileName) Then
+                If Me.DownloadHelpConfig(localFileName) Then
                     Me.FileName = localFileName
                     Me._helpConfigDocument = Serializer.HelpConfig.Deserialize(My.Computer.FileSystem.ReadAllText(Me.FileName))
                 End If
@@ -205,9 +205,9 @@ Public Class HelpConfig
     ''' The config is always fetched from the unversioned root:
     ''' ".../Help/3/CynoDor_HelpConfig.xml" becomes ".../Help/CynoDor_HelpConfig.xml". On any
     ''' error a minimal config with online help and no help files is written, so destFileName
-    ''' exists afterwards unless saving fails.
+    ''' exists afterwards unless saving fails, and False is returned.
     ''' </summary>
-    Private Sub DownloadHelpConfig(destFileName As String)
+    Private Function DownloadHelpConfig(destFileName As String) As Boolean
         'Versions/Permanent Link to CynoDor-Help might not be available in case of online-Update.
         Dim srcFile As String = Helper.UrlCombine(Me.HelpRoot, IO.Path.GetFileName(Me.FileName))
         If Me.Version > 0 Then
@@ -215,6 +215,7 @@ Public Class HelpConfig
         End If
         Try
             Helper.DownloadFile(srcFile, destFileName)
+            Return True
 
         Catch ex As Exception
             Dim fallbackConfig As XElement
@@ -223,8 +224,9 @@ Public Class HelpConfig
                                      <HelpFiles></HelpFiles>
                                  </HelpConfig>
             fallbackConfig.Save(destFileName)
+            Return False
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' The whole address is lowercased, so online pages must be reachable under lowercase

@@ -16,6 +16,7 @@ Public Class HelpJobTests
                 <HelpFile Config=""Demo"" Title=""Demo Hilfe"" LocalURL=""local"" />
                 <HelpFile Config=""Own"" LocalURL=""local""><Topics><Topic ID=""7"" FileName=""own.html"" /></Topics></HelpFile>
                 <HelpFile Config=""Web"" WebURL=""web"" Default=""start.html"" UrlSeparator=""#""><Topics><Topic ID=""7"" FileName=""own.html"" /></Topics></HelpFile>
+                <HelpFile Config=""Secure"" WebURL=""https://secure.helpportal.example/help""><Topics><Topic ID=""7"" FileName=""own.html"" /></Topics></HelpFile>
             </HelpFiles></HelpConfig>")
         File.WriteAllText(Path.Combine(pages, "Topic.xml"), "<Topic ID=""7"" FileName=""page7.html"" /><Topic ID=""9"" FileName=""a.html"" /><Topic ID=""9"" FileName=""b.html"" />")
         Return pages
@@ -69,6 +70,8 @@ Public Class HelpLookupTests
         Assert.Equal(New Uri(Path.Combine(pages, "own.html")), New HelpConfig(Path.Combine(folder, "Own"), folder, 0, "", True).GetUri(7))
         ' No local folder for Web: its online address, with its own separator.
         Assert.Equal("http://www.helpportal.example/help/web/start.html#own.html", New HelpConfig(Path.Combine(folder, "Web"), folder, 0, "", True).GetUri(7).OriginalString)
+        ' An absolute https address stands as it is.
+        Assert.Equal("https://secure.helpportal.example/help/index.html?own.html", New HelpConfig(Path.Combine(folder, "Secure"), folder, 0, "", True).GetUri(7).OriginalString)
     End Sub
 
     <Fact>

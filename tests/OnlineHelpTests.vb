@@ -35,4 +35,13 @@ Public Class OnlineHelpTests
         Assert.Equal(Global.CynoDor.Help.My.Resources.HelpNotAvailable, shown.Message)
         Assert.Contains("http://www.helpportal.example/Help/700/CynoDor_Management/Topic.xml", File.ReadLines(ErrorTests.LogFile).Last())
     End Sub
+
+    <Fact>
+    Public Sub UnreachablePortalKeepsTheLocalConfig()
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("127.0.0.1", PortalStandIn.FreePort())
+        Dim folder = HelpJobTests.NewFolder()
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "portal", "Help", HelpConfig.FilenameHelpconfig), Path.Combine(folder, HelpConfig.FilenameHelpconfig))
+
+        Assert.Equal("CynoDor Verwaltung", New HelpConfig(Path.Combine(folder, "CynoDor_Management"), folder, 700, "", False).HelpFile.GetTitle())
+    End Sub
 End Class

@@ -99,7 +99,7 @@ Namespace Fehler
                 Dim stacktrace As String
 
                 stacktrace = info.GetStackStrace
-                stacktrace.Replace(Environment.NewLine, ";")
+                stacktrace = stacktrace.Replace(Environment.NewLine, ";")
 
 
                 ' Auf einer Zeile , werden Umbrüche ist CynoDor.debug.dat störend, 

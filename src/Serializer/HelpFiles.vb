@@ -173,7 +173,7 @@ Namespace Serializer
 
         Public Function GetWebURL(helpRoot As String) As String
             Dim retVal As String = Me.GetWebURL()
-            If Not retVal.StartsWith("http://") AndAlso Not retVal.StartsWith("www") Then
+            If Not retVal.StartsWith("http://") AndAlso Not retVal.StartsWith("https://") AndAlso Not retVal.StartsWith("www") Then
                 retVal = Helper.UrlCombine(helpRoot, retVal)
             End If
             Return retVal
