@@ -19,8 +19,8 @@ Module StartModule
             Dim uri As Uri = Nothing
 
 
-            Using Spalsh As New SplashScreen()
-                Spalsh.Show()
+            Using splash As New SplashScreen()
+                splash.Show()
 
                 Dim debug = False
 
@@ -70,9 +70,9 @@ Module StartModule
                             ' and anything else leaves it off.
                             If Not Boolean.TryParse(My.Application.CommandLineArgs.Item(paramIndex).Trim(), offline) Then
 
-                                Dim oI As Integer = 0
-                                If Integer.TryParse(My.Application.CommandLineArgs.Item(paramIndex).Trim(), oI) Then
-                                    offline = (oI = 1)
+                                Dim offlineNumber As Integer = 0
+                                If Integer.TryParse(My.Application.CommandLineArgs.Item(paramIndex).Trim(), offlineNumber) Then
+                                    offline = (offlineNumber = 1)
                                 End If
 
                             End If
@@ -111,36 +111,36 @@ Module StartModule
         Catch ex As Exception
             Fehler.Message.Show(ex)
 
-            Dim s = ""
+            Dim commandLine = ""
 
             For Each arg In My.Application.CommandLineArgs
-                s = $"{s} {arg}"
+                commandLine = $"{commandLine} {arg}"
             Next
 
-            Protocol.Write(New Exception(s))
+            Protocol.Write(New Exception(commandLine))
         End Try
     End Sub
 
     Private Sub PrintHelp()
-        Dim string1 = New Text.StringBuilder()
-        string1.AppendLine("**********************")
-        string1.AppendLine("***   CynoDor Help   ***")
-        string1.AppendLine("**********************")
-        string1.AppendLine("")
-        string1.AppendLine("Das Program kann mit folgenden Parametern ausgeführt werden:")
-        string1.AppendLine("")
-        string1.AppendLine(" -config [ConfigName]")
-        string1.AppendLine(" -version [Version]")
-        string1.AppendLine(" -topicid [TopicID]")
-        string1.AppendLine(" -culture [CultureCod]")
-        string1.AppendLine(" -debug")
-        string1.AppendLine("")
-        string1.AppendLine("Beispiel:")
-        string1.AppendLine("  CynoDorHelp.exe -Config CynoDor_Management -TopicID 1002 -Version 700 -Culture de -debug")
+        Dim helpText = New Text.StringBuilder()
+        helpText.AppendLine("**********************")
+        helpText.AppendLine("***   CynoDor Help   ***")
+        helpText.AppendLine("**********************")
+        helpText.AppendLine("")
+        helpText.AppendLine("Das Program kann mit folgenden Parametern ausgeführt werden:")
+        helpText.AppendLine("")
+        helpText.AppendLine(" -config [ConfigName]")
+        helpText.AppendLine(" -version [Version]")
+        helpText.AppendLine(" -topicid [TopicID]")
+        helpText.AppendLine(" -culture [CultureCod]")
+        helpText.AppendLine(" -debug")
+        helpText.AppendLine("")
+        helpText.AppendLine("Beispiel:")
+        helpText.AppendLine("  CynoDorHelp.exe -Config CynoDor_Management -TopicID 1002 -Version 700 -Culture de -debug")
 
         Dim file = IO.Path.Combine(My.Application.Info.DirectoryPath, "ReadMe.txt")
         ' False overwrites any existing ReadMe.txt.
-        My.Computer.FileSystem.WriteAllText(file, string1.ToString(), False)
+        My.Computer.FileSystem.WriteAllText(file, helpText.ToString(), False)
     End Sub
 
 End Module
