@@ -72,13 +72,13 @@ Namespace Fehler
             If ex Is Nothing Then
                 Return ""
             End If
-            Dim tmp As String = ""
+            Dim trace As String = ""
             ' The innermost exception's entries come first, starting with its first stack line.
             ' Each outer exception then appends only the stack lines after its first one.
             If Not ex.InnerException Is Nothing Then
-                tmp = tmp & GetAllStacktrace(ex.InnerException)
+                trace = trace & GetAllStacktrace(ex.InnerException)
             ElseIf Not ex.StackTrace Is Nothing Then
-                tmp = GetLineFromStack(ex.StackTrace.Split(Environment.NewLine)(0))
+                trace = GetLineFromStack(ex.StackTrace.Split(Environment.NewLine)(0))
             Else
                 ' An innermost exception with no stack trace (one never thrown) makes the whole
                 ' result empty.
@@ -86,18 +86,18 @@ Namespace Fehler
             End If
 
             If Not ex.StackTrace Is Nothing Then
-                Dim a As String() = ex.StackTrace.Split(Environment.NewLine)
-                For i As Integer = 1 To a.Length - 1
-                    tmp = tmp & "; " & GetLineFromStack(a(i))
+                Dim lines As String() = ex.StackTrace.Split(Environment.NewLine)
+                For i As Integer = 1 To lines.Length - 1
+                    trace = trace & "; " & GetLineFromStack(lines(i))
                 Next
 
             End If
 
-            Return tmp
+            Return trace
         End Function
 
         Private Function GetExMessage(stackDetail As StackDetail) As String
-            Dim tmp() As String = Nothing
+            Dim entries() As String = Nothing
             ' Zeile für Zeile
             Dim msg As String = _ex.Message
 
@@ -112,44 +112,41 @@ Namespace Fehler
             Select Case stackDetail
                 Case Info.StackDetail.Full
                     msg = msg + Environment.NewLine + "In: " & GetMethod()
-                    Dim f As String = GetFileName(_ex)
+                    Dim source As String = GetFileName(_ex)
                     ' Without symbol files the file name is empty, and the "(file line)" part is
                     ' left out.
-                    If f IsNot Nothing AndAlso f <> "" Then
-                        f = f + " " + GetFileLineNumber(_ex).ToString
-                        msg = msg + " (" & f & ")"
+                    If source IsNot Nothing AndAlso source <> "" Then
+                        source = source + " " + GetFileLineNumber(_ex).ToString
+                        msg = msg + " (" & source & ")"
                     End If
-                    Exit Select
 
                 Case Info.StackDetail.Short
 
                     If GetStackStrace IsNot Nothing Then
                         ' The condensed trace is split at ';' and walked from the last entry to
                         ' the first.
-                        tmp = GetStackStrace.Split(";"c)
+                        entries = GetStackStrace.Split(";"c)
                     End If
-                    If Not tmp Is Nothing AndAlso tmp.Length > 0 Then
+                    If Not entries Is Nothing AndAlso entries.Length > 0 Then
                         msg = msg + vbCrLf & vbCrLf & "Stack:" + vbCrLf
-                        Dim s As String = ""
-                        Dim i As Integer = 0
+                        Dim stack As String = ""
 
-                        For i = tmp.Length - 1 To 0 Step -1
+                        For i As Integer = entries.Length - 1 To 0 Step -1
 
-                            Dim a As String = tmp(i)
+                            Dim entry As String = entries(i)
 
                             ' Keeps the two last and the two first entries, in reverse order. With
                             ' 6 entries the result is entries 5 and 4, a "..." line, then entries
                             ' 1 and 0. With 4 or fewer entries all of them appear.
-                            If (i < 2 Or (i >= tmp.Length - 2)) Then
-                                s = s + " -> " + a.Trim
+                            If (i < 2 Or (i >= entries.Length - 2)) Then
+                                stack = stack + " -> " + entry.Trim
                             End If
-                            If i = tmp.Length - 2 Then
-                                s = s + Environment.NewLine + "..." & Environment.NewLine
+                            If i = entries.Length - 2 Then
+                                stack = stack + Environment.NewLine + "..." & Environment.NewLine
                             End If
                         Next
-                        msg = msg + s
+                        msg = msg + stack
                     End If
-                    Exit Select
 
 
                 Case Info.StackDetail.None
@@ -157,7 +154,6 @@ Namespace Fehler
                     ' Discards everything built above: only the outer message remains, without the
                     ' inner message or the type.
                     msg = _ex.Message & Environment.NewLine
-                    Exit Select
             End Select
 
 
@@ -187,22 +183,22 @@ Namespace Fehler
         ''' </summary>
         Private Function GetMethod() As String
             Try
-                Dim p As String = ""
+                Dim method As String = ""
                 Try
                     ' FrameCount - 1 is the last frame of the exception's trace, the outermost
                     ' method the exception passed through.
-                    p = GetLastStackFrame(_ex).GetMethod().ReflectedType.FullName + "." + GetLastStackFrame(_ex).GetMethod().Name
+                    method = GetLastStackFrame(_ex).GetMethod().ReflectedType.FullName + "." + GetLastStackFrame(_ex).GetMethod().Name
                 Catch ex As Exception
                 End Try
 
-                If p = "" Then
+                If method = "" Then
                     Try
-                        p = _ex.TargetSite.ReflectedType.FullName + "." + _ex.TargetSite.Name
+                        method = _ex.TargetSite.ReflectedType.FullName + "." + _ex.TargetSite.Name
                     Catch f As Exception
                     End Try
                 End If
 
-                Return p
+                Return method
             Catch ex As Exception : Return Nothing
             End Try
 
@@ -239,7 +235,7 @@ Namespace Fehler
         Private Shared Function GetFileNameFromStack(valStackTrace As String) As String
 
             If valStackTrace Is Nothing OrElse valStackTrace = "" Then Return ""
-            Dim msg As String = ""
+            Dim fileName As String = ""
 
 
             Try
@@ -249,12 +245,12 @@ Namespace Fehler
 
                 m = r.Match(valStackTrace)
                 If Not m Is Nothing Then
-                    msg = m.Value.Trim.Replace("\\", "").Replace(":", "")
+                    fileName = m.Value.Trim.Replace("\\", "").Replace(":", "")
                 End If
             Catch ex As Exception
             End Try
 
-            Return msg
+            Return fileName
         End Function
 
         ''' <summary>
@@ -266,7 +262,7 @@ Namespace Fehler
         ''' </returns>
         Private Shared Function GetLineNumberFromStack(StackTrace As String) As String
             ' Line number from stack
-            Dim msg As String = ""
+            Dim lineNumber As String = ""
             'Suche Line ({File}:Zeile {num}
             Try
 
@@ -277,12 +273,12 @@ Namespace Fehler
 
                 m = r.Match(StackTrace)
                 If Not m Is Nothing Then
-                    msg = m.Value.Replace(":Zeile", "").Trim
+                    lineNumber = m.Value.Replace(":Zeile", "").Trim
                 End If
             Catch ex As Exception
             End Try
 
-            Return msg
+            Return lineNumber
         End Function
 
         ''' <summary>
@@ -330,43 +326,43 @@ Namespace Fehler
         ''' Returns the file name without directory, or "" if it cannot be determined.
         ''' </summary>
         Private Shared Function GetFileName(ex As Exception) As String
-            Dim msg As String = ""
+            Dim fileName As String = ""
             Try
                 Dim st As System.Diagnostics.StackFrame = GetFirstStackFrame(ex)
                 If st IsNot Nothing Then
-                    msg = st.GetFileName()
+                    fileName = st.GetFileName()
                 Else
-                    msg = GetFileNameFromStack(ex.StackTrace)
+                    fileName = GetFileNameFromStack(ex.StackTrace)
                 End If
-                If msg IsNot Nothing Then
-                    Dim f As New IO.FileInfo(msg)
+                If fileName IsNot Nothing Then
+                    Dim f As New IO.FileInfo(fileName)
                     ' An empty or invalid name makes FileInfo throw, and the Catch turns that into
                     ' "".
-                    msg = f.Name
+                    fileName = f.Name
                 End If
-            Catch fe As Exception : msg = ""
+            Catch fe As Exception : fileName = ""
             End Try
 
-            Return msg
+            Return fileName
         End Function
 
         Private Shared Function GetFileLineNumber(ex As Exception) As Integer
-            Dim msg As Integer = 0
+            Dim lineNumber As Integer = 0
 
             Try
                 Dim st As System.Diagnostics.StackFrame = GetFirstStackFrame(ex)
                 If st IsNot Nothing Then
-                    msg = st.GetFileLineNumber()
+                    lineNumber = st.GetFileLineNumber()
                 Else
                     ' If there is no line match, Convert.ToInt32("") throws and the result is 0.
-                    msg = Convert.ToInt32(GetLineNumberFromStack(ex.StackTrace))
+                    lineNumber = Convert.ToInt32(GetLineNumberFromStack(ex.StackTrace))
                 End If
 
 
-            Catch fe As Exception : msg = 0
+            Catch fe As Exception : lineNumber = 0
             End Try
 
-            Return msg
+            Return lineNumber
         End Function
 #End Region
     End Class
