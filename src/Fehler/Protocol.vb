@@ -69,14 +69,14 @@ Namespace Fehler
         ''' Eintrag im Stream</remarks>
         Private Shared Sub WriteCynoDorDebugDat(info As Info)
             Dim sformat As String
-            Dim s(10) As String
-            Dim BackupFileName As String
-            Dim _append As Boolean
+            Dim columns(10) As String
+            Dim protocolFileName As String
+            Dim append As Boolean
 
             Dim sw As IO.StreamWriter = Nothing
             Try
 
-                BackupFileName = IO.Path.Combine(My.Application.Info.DirectoryPath, "CynoDor.Debug.dat")
+                protocolFileName = IO.Path.Combine(My.Application.Info.DirectoryPath, "CynoDor.Debug.dat")
 
                 Dim strcomputer As String = My.Computer.Name
                 Dim session As String = ""
@@ -114,38 +114,38 @@ Namespace Fehler
                 sformat = "{0};{1};{2};{3};{4};{5};{6};{7};{8};{9};{10}"
 
                 ' Date and time use the current culture's format.
-                s(0) = DateTime.Now.ToShortDateString
-                s(1) = DateTime.Now.ToLongTimeString
-                s(2) = strcomputer
-                s(3) = session
-                s(4) = username
-                s(5) = app
-                s(6) = info.GetSourceFile
-                s(7) = info.GetFunction
-                s(8) = info.GetExceptionTyp
-                s(9) = msg
-                s(10) = stacktrace
+                columns(0) = DateTime.Now.ToShortDateString
+                columns(1) = DateTime.Now.ToLongTimeString
+                columns(2) = strcomputer
+                columns(3) = session
+                columns(4) = username
+                columns(5) = app
+                columns(6) = info.GetSourceFile
+                columns(7) = info.GetFunction
+                columns(8) = info.GetExceptionTyp
+                columns(9) = msg
+                columns(10) = stacktrace
 
-                ' The eleven values s(0) to s(10) fill the placeholders {0} to {10}.
-                sformat = String.Format(sformat, s)
+                ' The eleven values columns(0) to columns(10) fill the placeholders {0} to {10}.
+                sformat = String.Format(sformat, columns)
 
-                _append = False
-                If (IO.File.Exists(BackupFileName)) Then
-                    Dim f As New IO.FileInfo(BackupFileName)
+                append = False
+                If (IO.File.Exists(protocolFileName)) Then
+                    Dim f As New IO.FileInfo(protocolFileName)
                     ' Files under 1,000,000 bytes are appended to. A larger file is overwritten
                     ' and started again with the header, which bounds its size at about 1 MB.
-                    _append = f.Length < 1000000
+                    append = f.Length < 1000000
                 End If
 
                 ' Code page 1252 is used; anything reading the file must use the same encoding.
                 Dim encod As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
 
                 Try
-                    sw = New IO.StreamWriter(BackupFileName, _append, encod)
+                    sw = New IO.StreamWriter(protocolFileName, append, encod)
 
                     'Wenn neu angelegt , Header mit Spaltenüberschrift an den Anfang
-                    If Not _append Then
-                        ' The column order must match s(0) to s(10).
+                    If Not append Then
+                        ' The column order must match columns(0) to columns(10).
                         sw.WriteLine("Datum;Uhrzeit;Client;Session;Username;Anwendung;Quelldatei;Funktion;Fehlerart;Meldung;Stacktrace")
                     End If
                     sw.WriteLine(sformat)
