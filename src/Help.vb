@@ -173,7 +173,7 @@ Public Class HelpConfig
             Using client As New System.Net.WebClient
                 Dim url As String = Helper.UrlCombine(Me.HelpFile.GetWebURL(Me.HelpRoot), Me.HelpFile.GetDefault)
                 Try
-                    Dim response As String = client.DownloadString(url)
+                    client.DownloadString(url)
                     Me.UseOnlineHelp = True
                 Catch ex As System.Net.WebException
                     'Versions/Permanent Link to CynoDor-Help might not be available in case of online-Update.
