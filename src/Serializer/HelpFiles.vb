@@ -190,7 +190,7 @@ Namespace Serializer
 
             Select Case topicCount
                 Case 1
-                    Dim onlyTopic As Topic = Me.GetTopics(helpRoot, useOnlineHelp).TopicList.Where(Function(t) t.ID = topicID).Select(Function(t) t).First
+                    Dim onlyTopic As Topic = Me.GetTopics(helpRoot, useOnlineHelp).TopicList.Where(Function(t) t.ID = topicID).First
                     If String.IsNullOrEmpty(onlyTopic.FileName) Then
                         Fehler.Protocol.Write(New Exception(String.Format(My.Resources.InvalidTopic, topicID)))
                     End If
@@ -256,7 +256,7 @@ Namespace Serializer
         ''' </summary>
         Public Function GetHelpFile(name As String) As HelpFile
             If Me.HelpFileList.Where(Function(h) h.Config.ToLower = name.ToLower).Count = 1 Then
-                Return Me.HelpFileList.Where(Function(h) h.Config.ToLower = name.ToLower).Select(Function(h) h).First
+                Return Me.HelpFileList.Where(Function(h) h.Config.ToLower = name.ToLower).First
             Else
                 Return New HelpFile With {.Config = name}
             End If
